@@ -1,0 +1,241 @@
+using System;
+using System.IO;
+using System.Collections.Generic;
+using System.Globalization;
+using Microsoft.VisualBasic.CompilerServices;
+
+using Microsoft.VisualBasic;
+namespace ThermalFix
+{
+    [StandardModule]
+	sealed class Module1
+	{
+		static bool doTorsionalAnalysis = false;
+		static CultureInfo cult = CultureInfo.InvariantCulture;
+		static void CorrectFile(string origFile, bool checkAutotorIndication, bool isTorsionalInputFile)
+		{
+			string[] fileNames = File.ReadAllLines(origFile);
+			List<string> allLines = new List<string>();
+			int numberOfMaterials = 0, thermalVoids = 0, FRTIERVOID = 0, numberOfNodes = 0;
+			List<NodeOrVector> allNodes = new List<NodeOrVector>();
+			int numberOfSolidElements = 0;
+			List<SolidElement> allSolidElemsTemp = new List<SolidElement>();
+			if (checkAutotorIndication)
+				if (fileNames[0].ToLower().Contains("autotor"))
+					doTorsionalAnalysis = true;
+				else
+					doTorsionalAnalysis = false;
+			// A first line holding "autotor" or "reduction_coeff" is skipped as a header; any
+			// other first line is parsed like the rest.
+			int i = (fileNames[0].ToLower().Contains("autotor") | fileNames[0].ToLower().Contains("reduction_coeff")) ? 1 : 0;
+			for (; i <= (fileNames.Length - 1); i++)
+			{
+				var caseTrue = true;
+                // Tests run in this order, so a line holding both "NODOFSOLID" and "NODES" is
+                // taken as nodes. A "NNODE" or "NDIM" line is matched before the later tests.
+                if (caseTrue == fileNames[i].Contains("NNODE"))
+				{
+					string nodeString = Utils.SplitArg(fileNames[i])[1];
+					numberOfNodes = int.Parse(nodeString, cult);
+					allLines.Add(fileNames[i]);
+				}
+                else if (caseTrue == fileNames[i].Contains("NDIM"))
+				{
+					string dimensionString = Utils.SplitArg(fileNames[i])[1];
+					thermalVoids = int.Parse(dimensionString, cult);
+					allLines.Add(fileNames[i]);
+				}
+                else if (caseTrue == fileNames[i].Contains("ELEMENTS"))
+				{
+					allLines.Add(fileNames[i]);
+					i++;
+					// The "SOLID" count must be parsed before NODOFSOLID, because that block reads
+					// exactly this many element lines.
+					for (; !fileNames[i].Contains("END_ELEM"); i++)
+					{
+						if (fileNames[i].Contains("SOLID"))
+						{
+							string EltString = Utils.SplitArg(fileNames[i])[1];
+							numberOfSolidElements = int.Parse(EltString, cult);
+						}
+						allLines.Add(fileNames[i]);
+					}
+					allLines.Add(fileNames[i]);
+				}
+                else if (caseTrue == fileNames[i].Contains("NMAT"))
+				{
+					string numOfMatString = Utils.SplitArg(fileNames[i])[1];
+					numberOfMaterials = int.Parse(numOfMatString);
+					allLines.Add(fileNames[i]);
+				}
+                else if (caseTrue == fileNames[i].Contains("NODES"))
+				{
+					allLines.Add(fileNames[i]);
+					// This reads NNODE lines straight after the header, so NNODE must come before
+					// NODES in the file. A count of zero reads nothing.
+					for (int j = 0, loopTo1 = numberOfNodes - 1; j <= loopTo1; j++)
+					{
+						i++;
+						string[] nodeDefs = Utils.SplitArg(fileNames[i]);
+						NodeOrVector nodeTemp;
+						// An NDIM of 2 gives z = 0. Otherwise a fourth coordinate column must
+						// exist.
+						if (thermalVoids == 2)
+						{
+							nodeTemp = new NodeOrVector(double.Parse(nodeDefs[2], cult), double.Parse(nodeDefs[3], cult), 0d);
+						}
+						else
+						{
+							nodeTemp = new NodeOrVector(double.Parse(nodeDefs[2], cult), double.Parse(nodeDefs[3], cult), double.Parse(nodeDefs[4], cult));
+						}
+						allNodes.Add(nodeTemp);
+						allLines.Add(fileNames[i]);
+					}
+				}
+                else if (caseTrue == fileNames[i].Contains("NODOFSOLID"))
+				{
+					allLines.Add(fileNames[i]);
+					for (int j = 0, loopTo2 = numberOfSolidElements - 1; j <= loopTo2; j++)
+					{
+						i++;
+						string[] solidDefs = Utils.SplitArg(fileNames[i]);
+						SolidElement elem = new SolidElement();
+						elem.elemNumber = int.Parse(solidDefs[1], cult);
+						elem.node1 = int.Parse(solidDefs[2], cult);
+						elem.node2 = int.Parse(solidDefs[3], cult);
+						elem.node3 = int.Parse(solidDefs[4], cult);
+						elem.node4 = int.Parse(solidDefs[5], cult);
+						if (elem.node4 == 0)
+							elem.numberOfNodes = 3;
+						else
+							elem.numberOfNodes = 4;
+						elem.mat = int.Parse(solidDefs[6], cult);
+						elem.epsrsolid = double.Parse(solidDefs[7], cult);
+						allSolidElemsTemp.Add(elem);
+						allLines.Add(fileNames[i]);
+					}
+				}
+                else if (caseTrue == fileNames[i].Contains("VOID"))
+				{
+					allLines.Add(fileNames[i]);
+					i++;
+					List<VoidFrontier> theListOfVoids = new List<VoidFrontier>();
+					int numOfVoids = 0;
+					for (; !fileNames[i].Contains("END_VOID"); i++)
+					{
+						numOfVoids++;
+						string[] voidDefs = Utils.SplitArg(fileNames[i]);
+						VoidFrontier vf = new VoidFrontier();
+						int SolidElemNum = int.Parse(voidDefs[1], cult);
+						// Element numbers are 1-based positions in the order read. Element 5 is
+						// allSolidElemsTemp[4], so NODOFSOLID must appear before VOID.
+						vf.solidElement = allSolidElemsTemp[SolidElemNum - 1];
+						vf.frontier = int.Parse(voidDefs[2], cult);
+						theListOfVoids.Add(vf);
+					}
+					int numberToPlay = theListOfVoids.Count;
+					// An empty VOID block throws here, because the chain needs a starting
+					// frontier.
+					VoidFrontier anyVoid = theListOfVoids[0];
+					int nextNode = anyVoid.GetFirstNodeOfFrontier();
+					string newVoidString = "    ELEM    " + anyVoid.solidElement.elemNumber + "    " + anyVoid.frontier;
+					allLines.Add(newVoidString);
+					theListOfVoids.Remove(anyVoid);
+					var altLines = new List<string>();
+					// Each pass links the frontier sharing the current end node. The new end is
+					// the far node of that frontier. For example, edge 3-7 after node 3 moves the
+					// walk to node 7. A frontier that cannot be reached gives null and throws.
+					for (int j = 2, loopTo5 = numberToPlay; j <= loopTo5; j++)
+					{
+						bool currentIndicatesFirstNode = false;
+						anyVoid = ListExtensions.LookForNextFaceWithNodeNumber(theListOfVoids, nextNode, ref currentIndicatesFirstNode);
+						if (currentIndicatesFirstNode)
+							nextNode = anyVoid.GetSecondNodeOfFrontier();
+						else
+							nextNode = anyVoid.GetFirstNodeOfFrontier();
+						theListOfVoids.Remove(anyVoid);
+						newVoidString = "    ELEM    " + anyVoid.solidElement.elemNumber + "    " + anyVoid.frontier;
+						allLines.Add(newVoidString);
+						altLines.Add(newVoidString);
+						// The side file is rewritten each pass, so after the loop it holds every
+						// chained line except the first.
+						string altPath = origFile.ToLower().Replace(".dat", "temp.txt");
+						File.WriteAllLines(altPath, altLines);
+					}
+					allLines.Add(fileNames[i]);
+					// Keeps the largest VOID block count so far. It is raised to 100 later if
+					// smaller.
+					if (numOfVoids > FRTIERVOID)
+						FRTIERVOID = numOfVoids;
+				}
+                else if (caseTrue == fileNames[i].Contains("MATERIALS"))
+				{
+					allLines.Add(fileNames[i]);
+					for (int j = 0, loopTo6 = numberOfMaterials - 1; j <= loopTo6; j++)
+					{
+						i++;
+						string[] matDefs = Utils.SplitArg(fileNames[i]);
+						// A USER1 material is replaced by the non-blank lines of its file, each
+						// prefixed with two tabs, plus a count header. For torsional input this is
+						// skipped and the two lines are copied unchanged.
+						if (matDefs[0].Contains("USER1") & !isTorsionalInputFile)
+						{
+							i++;
+							string[] matString = Utils.SplitArg(fileNames[i]);
+							if (matString[0].Contains("User_Mat_File"))
+							{
+								string matFile = matString[1];
+								// The material file is looked up in the same directory as the
+								// input file.
+								string MatFilePath = Path.GetDirectoryName(origFile) + "\\" + matFile;
+								string[] onlyMatLines = File.ReadAllLines(MatFilePath);
+								var numOfLines = new List<string>();
+								int cnt = 0;
+								int loopTo7 = onlyMatLines.Length;
+								for (int j2 = 0, loopTo8 = loopTo7 - 1; j2 <= loopTo8; j2++)
+								{
+									if (!string.IsNullOrWhiteSpace(onlyMatLines[j2]))
+									{
+										cnt++;
+										numOfLines.Add("\t\t" + onlyMatLines[j2]);
+									}
+								}
+								allLines.Add("USER1  " + cnt);
+								foreach (string oml in numOfLines)
+									allLines.Add(oml);
+							}
+						}
+						else
+						{
+							allLines.Add(fileNames[i]);
+							i++;
+							allLines.Add(fileNames[i]);
+						}
+					}
+				}
+				else
+					allLines.Add(fileNames[i]);
+			}
+			List<string> finalLines = new List<string>();
+			for (int i2 = 0, loopTo10 = allLines.Count - 1; i2 <= loopTo10; i2++)
+			{
+				bool caseTrue2 = true;
+                if (caseTrue2 == allLines[i2].Contains("FRTIERVOID"))
+				{
+					// The written frontier size is never below 100. For example, 12 voids give 100
+					// and 150 give 150.
+					if (FRTIERVOID < 100)
+						FRTIERVOID = 100;
+					string voids = "      FRTIERVOID     " + FRTIERVOID;
+					finalLines.Add(voids);
+				}
+				else
+					finalLines.Add(allLines[i2]);
+			}
+			// ToLower applies to the whole path, so the output path is lowercase. A path without
+			// ".dat" overwrites the input.
+			string newInFile = origFile.ToLower().Replace(".dat", ".in");
+			File.WriteAllLines(newInFile, finalLines);
+		}
+	}
+}
