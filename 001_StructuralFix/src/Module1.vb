@@ -552,7 +552,8 @@ Module Module1
                             ' Add a trapezoidal beam
                             Dim vals As String() = SplitArg(allLines(i))
                             Dim beamN As Integer = Integer.Parse(vals(1), cult)
-                            Dim bm As BeamElement = beams(beamN - 1)
+                            Dim num As Integer = beamNumbers.FindIndex(Function(elemNumb) elemNumb = beamN) + 1
+                            Dim bm As BeamElement = beams(num - 1)
                             Dim nodtmpbeam1 As Integer = bm.node1
                             Dim nodtmpbeam2 As Integer = bm.node3
                             Dim valInit As Vector
@@ -575,7 +576,7 @@ Module Module1
                             If rev_beams.Contains(beamN) Then trapload.ReverseNodesAndValues()
 
                             Dim str As String = vals(0) + "     " +
-                                       beamN.ToString + " "
+                                       num.ToString + " "
 
                             If numDims = 2 Then
                                 str += " " +

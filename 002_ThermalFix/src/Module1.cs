@@ -5,6 +5,7 @@ using System.Globalization;
 using Microsoft.VisualBasic.CompilerServices;
 
 using Microsoft.VisualBasic;
+using StructuralFix;
 namespace ThermalFix
 {
     [StandardModule]
@@ -12,12 +13,22 @@ namespace ThermalFix
 	{
 		static bool doTorsionalAnalysis = false;
 		static CultureInfo cult = CultureInfo.InvariantCulture;
+		// args[0] is the project folder; folder "sect.gid" holds "sect.dat" and, for autotor,
+		// the torsion input "sect-1.dat".
+		static void Main(string[] args)
+		{
+			string dirName = new DirectoryInfo(args[0]).Name;
+			string name = args[0] + "\\" + dirName.Remove(dirName.Length - 4);
+			CorrectFile(name + ".dat", true, false);
+			if (doTorsionalAnalysis)
+				CorrectFile(name + "-1.dat", false, true);
+		}
 		static void CorrectFile(string origFile, bool checkAutotorIndication, bool isTorsionalInputFile)
 		{
 			string[] fileNames = File.ReadAllLines(origFile);
 			List<string> allLines = new List<string>();
 			int numberOfMaterials = 0, thermalVoids = 0, FRTIERVOID = 0, numberOfNodes = 0;
-			List<NodeOrVector> allNodes = new List<NodeOrVector>();
+			List<Entity3D> allNodes = new List<Entity3D>();
 			int numberOfSolidElements = 0;
 			List<SolidElement> allSolidElemsTemp = new List<SolidElement>();
 			if (checkAutotorIndication)
@@ -77,16 +88,16 @@ namespace ThermalFix
 					{
 						i++;
 						string[] nodeDefs = Utils.SplitArg(fileNames[i]);
-						NodeOrVector nodeTemp;
+						Entity3D nodeTemp;
 						// An NDIM of 2 gives z = 0. Otherwise a fourth coordinate column must
 						// exist.
 						if (thermalVoids == 2)
 						{
-							nodeTemp = new NodeOrVector(double.Parse(nodeDefs[2], cult), double.Parse(nodeDefs[3], cult), 0d);
+							nodeTemp = new Entity3D(double.Parse(nodeDefs[2], cult), double.Parse(nodeDefs[3], cult), 0d);
 						}
 						else
 						{
-							nodeTemp = new NodeOrVector(double.Parse(nodeDefs[2], cult), double.Parse(nodeDefs[3], cult), double.Parse(nodeDefs[4], cult));
+							nodeTemp = new Entity3D(double.Parse(nodeDefs[2], cult), double.Parse(nodeDefs[3], cult), double.Parse(nodeDefs[4], cult));
 						}
 						allNodes.Add(nodeTemp);
 						allLines.Add(fileNames[i]);

@@ -15,6 +15,18 @@ namespace TorToTemFix
         private static double redCoeffForTor = 1;
         private static CultureInfo cult = CultureInfo.InvariantCulture;
 
+        /// <summary>
+        /// args[0] is the project folder; its files are named after the folder less its last four
+        /// characters, so folder "sect.gid" gives "sect-1.dat" and "sect-1.t0r".
+        /// </summary>
+        static void Main(string[] args)
+        {
+            workingDirectory = args[0];
+            string dirName = new DirectoryInfo(workingDirectory).Name;
+            string name = workingDirectory + "\\" + dirName.Remove(dirName.Length - 4);
+            ReadReductionCoeffForTorsion(name + "-1.dat");
+            CopyTorFileToTemFile(name + "-1.t0r");
+        }
 
         /// <summary>
         /// Only the first line is read, and only if it contains reduction_coeff; the value is its
