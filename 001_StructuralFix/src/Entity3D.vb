@@ -76,7 +76,7 @@ Public Class Entity3D
     ''' coordinates. Coordinates are compared exactly, with no tolerance.
     ''' </summary>
     Public Overrides Function Equals(obj As Object) As Boolean
-        If (Not obj.GetType.Equals(Me.GetType)) Then Return False
+        If (obj Is Nothing OrElse Not obj.GetType.Equals(Me.GetType)) Then Return False
 
         Dim ob As Entity3D
         ob = TryCast(obj, Entity3D)

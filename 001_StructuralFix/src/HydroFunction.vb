@@ -16,7 +16,7 @@ Public Class HydroFunction
     ''' weight compared exactly.
     ''' </summary>
     Public Overrides Function Equals(obj As Object) As Boolean
-        If (Not obj.GetType.Equals(Me.GetType)) Then Return False
+        If (obj Is Nothing OrElse Not obj.GetType.Equals(Me.GetType)) Then Return False
 
         Dim ob As HydroFunction
         ob = TryCast(obj, HydroFunction)

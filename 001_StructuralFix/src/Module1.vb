@@ -431,10 +431,9 @@ Module Module1
                         i += 1
                         Dim vals As String() = SplitArg(allLines(i))
                         Dim str As String = vals(0)
-                        ' CDbl/CInt followed by CStr normalizes the numbers, so "1.50" and "1.5"
-                        ' give the same section. These conversions use the current culture, not
-                        ' cult. Duplicates are found through TrussSection.Equals.
-                        Dim newSec As New TrussSection(vals(0), CStr(CDbl(vals(1))), CStr(CDbl(vals(2))), CStr(CInt(vals(3))))
+                        ' Parsing followed by CStr normalizes the numbers, so "1.50" and "1.5"
+                        ' give the same section. Duplicates are found through TrussSection.Equals.
+                        Dim newSec As New TrussSection(vals(0), CStr(Double.Parse(vals(1), cult)), CStr(Double.Parse(vals(2), cult)), CStr(CInt(Double.Parse(vals(3), cult))))
                         If trussSections.Contains(newSec) Then
                             newDef = False
                         Else
@@ -450,7 +449,7 @@ Module Module1
                         trussSecNumbers.Add(elname)
                         ' vals(4) to vals(7) repeat the section fields, so the element is matched
                         ' against the sections stored above. vals(2) and vals(3) are its nodes.
-                        Dim sec As New TrussSection(vals(4), CStr(CDbl(vals(5))), CStr(CDbl(vals(6))), CStr(CInt(vals(7))))
+                        Dim sec As New TrussSection(vals(4), CStr(Double.Parse(vals(5), cult)), CStr(Double.Parse(vals(6), cult)), CStr(CInt(Double.Parse(vals(7), cult))))
 
                         Dim hhsdu As Integer = Integer.Parse(CStr(trussSections.FindIndex(Function(secname As TrussSection) secname.Equals(sec))), cult) + 1
 
@@ -650,7 +649,7 @@ Module Module1
                     For Each iteratedhydro In waterTablesFunctions
 
                         newFil.Add(" WATERTABLE " + iteratedhydro.name.ToString)
-                        newFil.Add(" SPECWEIGHT " + iteratedhydro.specificWeight.ToString)
+                        newFil.Add(" SPECWEIGHT " + iteratedhydro.specificWeight.ToString(cult))
 
                         For Each elemheat In waterTablesHydros
 
@@ -754,7 +753,7 @@ Module Module1
         Next
 
         ' Output file with .in extension
-        Dim newFile As String = origFile.ToLower.Replace(".dat", ".in")
+        Dim newFile As String = Path.ChangeExtension(origFile, ".in")
 
         ' And write in file
         IO.File.WriteAllLines(newFile, newFil)

@@ -21,7 +21,7 @@ Public Class TrussSection
     ''' compared exactly.
     ''' </summary>
     Public Overrides Function Equals(obj As Object) As Boolean
-        If (Not obj.GetType.Equals(Me.GetType)) Then Return False
+        If (obj Is Nothing OrElse Not obj.GetType.Equals(Me.GetType)) Then Return False
 
         Dim ob As TrussSection
         ob = TryCast(obj, TrussSection)

@@ -97,14 +97,21 @@ bar.tem 0.001 355000000 1
  END_MASS"
 
     ''' <summary>
-    ''' Writes name.gid/name.dat in a new temporary folder, runs the program's entry point on the
-    ''' folder and returns the lines of name.in with their blanks folded to single spaces.
+    ''' Writes name.gid/name.dat in a new temporary folder, whose name holds ".dat", runs the
+    ''' program's entry point on the folder, under the given culture if any, and returns the lines
+    ''' of name.in with their blanks folded to single spaces.
     ''' </summary>
-    Private Shared Function Run(name As String, dat As String) As String()
-        Dim dir As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"), name & ".gid")
+    Private Shared Function Run(name As String, dat As String, Optional culture As String = Nothing) As String()
+        Dim dir As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".data", name & ".gid")
         Directory.CreateDirectory(dir)
         File.WriteAllText(Path.Combine(dir, name & ".dat"), dat)
-        GetType(Node).Assembly.EntryPoint.Invoke(Nothing, New Object() {New String() {dir}})
+        Dim previous As Globalization.CultureInfo = Globalization.CultureInfo.CurrentCulture
+        If culture IsNot Nothing Then Globalization.CultureInfo.CurrentCulture = New Globalization.CultureInfo(culture)
+        Try
+            GetType(Node).Assembly.EntryPoint.Invoke(Nothing, New Object() {New String() {dir}})
+        Finally
+            Globalization.CultureInfo.CurrentCulture = previous
+        End Try
         Return File.ReadAllLines(Path.Combine(dir, name & ".in")).Select(
             Function(l) String.Join(" ", l.Split(New Char() {" "c, ControlChars.Tab}, StringSplitOptions.RemoveEmptyEntries))).ToArray()
     End Function
@@ -167,6 +174,9 @@ ipe.tem
                       "ELEM 1 1 3 7 6 1", "ELEM 2 3 5 8 6 2", "ELEM 3 1 2 6 6 1", "NODOFTRUSS",
                       "bar.tem 0.0010 355000000 1", "rod.tem 0.002 235000000 1",
                       "ELEM 1 1 6 1", "ELEM 2 5 8 2", "ELEM 3 2 6 1", "RELAX_ELEM"}, After(out, "NODOFSHELL", 15))
+        ' Dot decimals are read the same where the culture's decimal is a comma.
+        Assert.Equal({"bar.tem 0.0010 355000000 1", "rod.tem 0.002 235000000 1", "ELEM 1 1 6 1", "ELEM 2 5 8 2", "ELEM 3 2 6 1"},
+                     After(Run("frame", Frame3D, "de-DE"), "NODOFTRUSS", 5))
     End Sub
 
     <Fact>
@@ -191,6 +201,7 @@ ipe.tem
         Assert.Equal("HYDROST 2", out(3))
         Assert.Equal({"WATERTABLE WT1", "SPECWEIGHT 9810", "HYDROBM 1", "HYDROBM 3", "END_HYDRO",
                       "WATERTABLE WT2", "SPECWEIGHT 10000", "HYDROBM 2", "END_HYDRO", "MASS"}, After(out, "END_LOAD", 10))
+        Assert.Equal("SPECWEIGHT 10000.5", After(Run("frame", Frame3D.Replace("10000", "10000.5"), "de-DE"), "WATERTABLE WT2", 1)(0))
     End Sub
 
     <Fact>

@@ -170,7 +170,7 @@ namespace ThermalFix
 						altLines.Add(newVoidString);
 						// The side file is rewritten each pass, so after the loop it holds every
 						// chained line except the first.
-						string altPath = origFile.ToLower().Replace(".dat", "temp.txt");
+						string altPath = Path.ChangeExtension(origFile, null) + "temp.txt";
 						File.WriteAllLines(altPath, altLines);
 					}
 					allLines.Add(fileNames[i]);
@@ -187,8 +187,8 @@ namespace ThermalFix
 						i++;
 						string[] matDefs = Utils.SplitArg(fileNames[i]);
 						// A USER1 material is replaced by the non-blank lines of its file, each
-						// prefixed with two tabs, plus a count header. For torsional input this is
-						// skipped and the two lines are copied unchanged.
+						// prefixed with two tabs, plus a count header. For torsional input, or when
+						// no User_Mat_File follows, the two lines are copied unchanged.
 						if (matDefs[0].Contains("USER1") & !isTorsionalInputFile)
 						{
 							i++;
@@ -214,6 +214,11 @@ namespace ThermalFix
 								allLines.Add("USER1  " + cnt);
 								foreach (string oml in numOfLines)
 									allLines.Add(oml);
+							}
+							else
+							{
+								allLines.Add(fileNames[i - 1]);
+								allLines.Add(fileNames[i]);
 							}
 						}
 						else
@@ -243,9 +248,7 @@ namespace ThermalFix
 				else
 					finalLines.Add(allLines[i2]);
 			}
-			// ToLower applies to the whole path, so the output path is lowercase. A path without
-			// ".dat" overwrites the input.
-			string newInFile = origFile.ToLower().Replace(".dat", ".in");
+			string newInFile = Path.ChangeExtension(origFile, ".in");
 			File.WriteAllLines(newInFile, finalLines);
 		}
 	}

@@ -48,12 +48,12 @@ namespace ThermalFix.Tests
 ";
 
         /// <summary>
-        /// Writes name.gid/name.dat, name-1.dat and steel.txt in a new temporary folder and runs
-        /// the program's entry point on the folder, which it returns.
+        /// Writes name.gid/name.dat, name-1.dat and steel.txt in a new temporary folder, whose name
+        /// holds ".dat", and runs the program's entry point on the folder, which it returns.
         /// </summary>
         static string Run(string name, string dat, string torsionDat = null)
         {
-            string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"), name + ".gid");
+            string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".data", name + ".gid");
             Directory.CreateDirectory(dir);
             File.WriteAllText(Path.Combine(dir, name + ".dat"), dat);
             if (torsionDat != null)
@@ -102,6 +102,10 @@ namespace ThermalFix.Tests
             string[] lines = Lines(Run("sect", Sect), "sect.in");
             Assert.Equal(new[] { "USER1 3", "k 1 2", "c 3 4", "rho 7850", "INSULATION", "25. 4. 0.7", "TIME" },
                 After(lines, "MATERIALS", 7));
+
+            // A USER1 material given by its values is copied unchanged.
+            lines = Lines(Run("sect", Sect.Replace("User_Mat_File steel.txt", "25. 4. 0.7")), "sect.in");
+            Assert.Equal(new[] { "USER1", "25. 4. 0.7", "INSULATION" }, After(lines, "MATERIALS", 3));
         }
 
         [Fact]

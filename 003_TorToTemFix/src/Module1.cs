@@ -69,10 +69,9 @@ namespace TorToTemFix
 
                 if (torFileLines[l].Contains("GJ"))
                 {
-                    // Example: GJ 2000 with a coefficient of 0.8 gives GJ 1600. The output is
-                    // written with the current culture's ToString, not cult.
+                    // Example: GJ 2000 with a coefficient of 0.8 gives GJ 1600.
                     double gj = (double.Parse(Utils.SplitArgs(torFileLines[l])[1],cult)) * redCoeffForTor;
-                    string newGjLine = "     GJ=  " + gj.ToString();
+                    string newGjLine = "     GJ=  " + gj.ToString(cult);
                     newTorLines.Add(newGjLine);
                     // Stops copying after GJ so that the original GJ line is replaced, not
                     // duplicated.

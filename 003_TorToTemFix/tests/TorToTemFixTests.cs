@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using System.IO;
 using Xunit;
 
@@ -36,6 +37,13 @@ namespace TorToTemFix.Tests
 
             dir = Run("reduction_coeff 1.5", " MAKE.TEM\n", "sect.tem", " HOT\n");
             Assert.Contains("     GJ=  2000\n HOT", File.ReadAllText(Path.Combine(dir, "sect.tem")));
+
+            // GJ keeps a dot decimal where the culture's decimal is a comma.
+            CultureInfo previous = CultureInfo.CurrentCulture;
+            CultureInfo.CurrentCulture = new CultureInfo("de-DE");
+            try { dir = Run("reduction_coeff 0.00075", " MAKE.TEM\n", "sect.tem", " HOT\n"); }
+            finally { CultureInfo.CurrentCulture = previous; }
+            Assert.Contains("     GJ=  1.5\n HOT", File.ReadAllText(Path.Combine(dir, "sect.tem")));
         }
 
         [Fact]
