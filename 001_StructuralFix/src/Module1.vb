@@ -57,8 +57,8 @@ Module Module1
         Dim shellDefs As New List(Of String)
         Dim trussSections As New List(Of TrussSection)
         Dim beamNumbers As New List(Of Integer)
-        Dim shellTrusses As New List(Of Integer)
-        Dim trussSecNumbers As New List(Of Integer)
+        Dim shellNumbers As New List(Of Integer)
+        Dim trussNumbers As New List(Of Integer)
         Dim nodes As New List(Of Node)
         Dim localAxes As New List(Of LocalAxes)
 
@@ -68,7 +68,6 @@ Module Module1
         Dim waterTablesHydros As New Dictionary(Of Integer, HydroFunction)
 
         Dim rev_beams As New List(Of Integer)
-        Dim rev_NN As New List(Of Integer)
 
         ' Iterate
         For i As Integer = 0 To allLines.Length - 1
@@ -261,13 +260,13 @@ Module Module1
                             Dim a As Vector = New Vector(nodes(beam.node1 - 1), nodes(beam.node3 - 1))
                             Dim b As Vector = localAxes(beam.localAxesNumber - 1).x
                             ' Must be defined as a Boolean type, but used as a variable
-                            Dim ahsudh As Boolean = False
+                            Dim sameDirection As Boolean = False
                             ' node1 and node3 are swapped only when the call returns True and
-                            ' leaves ahsudh False.
-                            If a.HasTheSameDirectionAs(b, ahsudh) Then
+                            ' leaves sameDirection False.
+                            If a.HasTheSameDirectionAs(b, sameDirection) Then
                                 ' In fact, need exchange nodes only if a has different direction than b, but need to memo if a & b have the same direction,
-                                ' or a different one. Function HasTheSameDirectionAs above does it in variable ahsudh
-                                If Not ahsudh Then
+                                ' or a different one. Function HasTheSameDirectionAs above does it in variable sameDirection
+                                If Not sameDirection Then
                                     ' If vectors a & b, corresponded to local x axis and straight node 1/node3 line
                                     ' doesn't have the same direction, switch node1 and node3
                                     Dim tmpint As Integer = beam.node1
@@ -345,7 +344,7 @@ Module Module1
                         ' The section number is the 1-based position of the first stored
                         ' definition line equal to the name. When nothing matches, FindIndex gives
                         ' -1 and 0 is written.
-                        Dim secNum As Integer = Integer.Parse(CStr(beamDefs.FindIndex(Function(secname As String) secname = sectName)), cult) + 1
+                        Dim secNum As Integer = beamDefs.FindIndex(Function(secname As String) secname = sectName) + 1
                         beam.sectionNumber = secNum
                         beams.Add(beam)
 
@@ -405,20 +404,20 @@ Module Module1
                         i += 1
                         Dim vals As String() = SplitArg(allLines(i))
                         Dim elname As Integer = Integer.Parse(vals(1), cult)
-                        shellTrusses.Add(elname)
+                        shellNumbers.Add(elname)
 
                         ' The last token is the section name, and the tokens between the element
                         ' number and the name are copied unchanged.
                         Dim sectName As String = vals(vals.Length - 1)
 
-                        Dim sechhsdu As Integer = Integer.Parse(CStr(shellDefs.FindIndex(Function(secname As String) secname = sectName)), cult) + 1
+                        Dim shellSecNum As Integer = shellDefs.FindIndex(Function(secname As String) secname = sectName) + 1
 
                         Dim str As String = "      ELEM   " + (j + 1).ToString
 
                         For k = 2 To vals.Length - 2
                             str += "    " + vals(k)
                         Next
-                        str += "    " + sechhsdu.ToString
+                        str += "    " + shellSecNum.ToString
                         newFil.Add(str)
                     Next
                     ' if NODOFTRUSS
@@ -446,18 +445,18 @@ Module Module1
                         i += 1
                         Dim vals As String() = SplitArg(allLines(i))
                         Dim elname As Integer = Integer.Parse(vals(1), cult)
-                        trussSecNumbers.Add(elname)
+                        trussNumbers.Add(elname)
                         ' vals(4) to vals(7) repeat the section fields, so the element is matched
                         ' against the sections stored above. vals(2) and vals(3) are its nodes.
                         Dim sec As New TrussSection(vals(4), CStr(Double.Parse(vals(5), cult)), CStr(Double.Parse(vals(6), cult)), CStr(CInt(Double.Parse(vals(7), cult))))
 
-                        Dim hhsdu As Integer = Integer.Parse(CStr(trussSections.FindIndex(Function(secname As TrussSection) secname.Equals(sec))), cult) + 1
+                        Dim trussSecNum As Integer = trussSections.FindIndex(Function(secname As TrussSection) secname.Equals(sec)) + 1
 
                         Dim str As String = "      ELEM   " + (j + 1).ToString
                         For p As Integer = 2 To 3
                             str += "    " + vals(p)
                         Next
-                        str += "    " + hhsdu.ToString
+                        str += "    " + trussSecNum.ToString
                         newFil.Add(str)
                     Next
 
@@ -471,7 +470,7 @@ Module Module1
                             Dim vals As String() = SplitArg(allLines(i))
                             Dim elem As Integer = Integer.Parse(vals(1), cult)
                             ' Find elem
-                            Dim elemTruss As Integer = beamNumbers.FindIndex(Function(elemNumb) elemNumb = elem) + 1
+                            Dim beamNum As Integer = beamNumbers.FindIndex(Function(elemNumb) elemNumb = elem) + 1
 
                             Dim noderelax1, noderelax2 As NodeRelaxation
                             ' 2D lines give 3 release values per end, and other NDIM values give
@@ -504,7 +503,7 @@ Module Module1
                                               Double.Parse(vals(15), cult))
                             End If
                             ' Relax
-                            Dim relax As New BeamRelaxation(noderelax1, noderelax2, numDims, elemTruss)
+                            Dim relax As New BeamRelaxation(noderelax1, noderelax2, numDims, beamNum)
                             ' The element was swapped, so the end releases are swapped back to
                             ' stay on the same physical ends.
                             If rev_beams.Contains(elem) Then relax.ReverseNodes()
@@ -540,7 +539,7 @@ Module Module1
                             Dim vals As String() = SplitArg(allLines(i))
                             Dim elem As Integer = Integer.Parse(vals(1), cult)
                             ' Find elem
-                            Dim num As Integer = Integer.Parse(CStr(beamNumbers.FindIndex(Function(elemNumb) elemNumb = elem)), cult) + 1
+                            Dim num As Integer = beamNumbers.FindIndex(Function(elemNumb) elemNumb = elem) + 1
                             Dim lin As String = " " + vals(0) + "    " + num.ToString
                             For k = 2 To vals.Length - 1
                                 lin += "    " + vals(k)
@@ -594,7 +593,7 @@ Module Module1
                             Dim vals As String() = SplitArg(allLines(i))
 
                             Dim elem As Integer = Integer.Parse(vals(1), cult)
-                            Dim num As Integer = shellTrusses.FindIndex(Function(elemNumb) elemNumb = elem) + 1
+                            Dim num As Integer = shellNumbers.FindIndex(Function(elemNumb) elemNumb = elem) + 1
                             Dim lin As String = " " + vals(0) + "    " + num.ToString
                             For k = 2 To vals.Length - 1
                                 lin += "    " + vals(k)
@@ -621,22 +620,22 @@ Module Module1
 
                         i += 1
                         vals = SplitArg(allLines(i))
-                        Dim speciWeight As Double = Double.Parse(vals(1), cult)
+                        Dim specificWeight As Double = Double.Parse(vals(1), cult)
 
-                        Dim hydro As New HydroFunction(hydroname, speciWeight)
+                        Dim hydro As New HydroFunction(hydroname, specificWeight)
                         If Not waterTablesFunctions.Contains(hydro) Then
                             waterTablesFunctions.Add(hydro)
                         End If
 
-                        ' Add waltmp instruction
+                        ' Element line
                         i += 1
                         vals = SplitArg(allLines(i))
                         Dim elemNum As Integer = Integer.Parse(vals(1), cult)
-                        Dim waltmppont As Integer = beamNumbers.FindIndex(Function(elemNumb) elemNumb = elemNum) + 1
+                        Dim hydroBeamNum As Integer = beamNumbers.FindIndex(Function(elemNumb) elemNumb = elemNum) + 1
                         ' Keys are new beam numbers. Dictionary.Add throws ArgumentException when
                         ' the same key comes twice, including two elements that are not found,
                         ' which both give 0.
-                        waterTablesHydros.Add(waltmppont, hydro)
+                        waterTablesHydros.Add(hydroBeamNum, hydro)
 
                         i += 1
                     Next
@@ -648,13 +647,13 @@ Module Module1
                     ' listing all its elements.
                     For Each iteratedhydro In waterTablesFunctions
 
-                        newFil.Add(" WATERTABLE " + iteratedhydro.name.ToString)
+                        newFil.Add(" WATERTABLE " + iteratedhydro.name)
                         newFil.Add(" SPECWEIGHT " + iteratedhydro.specificWeight.ToString(cult))
 
-                        For Each elemheat In waterTablesHydros
+                        For Each beamHydro In waterTablesHydros
 
-                            Dim elem As Integer = elemheat.Key
-                            Dim hydro As HydroFunction = elemheat.Value
+                            Dim elem As Integer = beamHydro.Key
+                            Dim hydro As HydroFunction = beamHydro.Value
                             If iteratedhydro.Equals(hydro) Then
                                 newFil.Add(" HYDROBM " + elem.ToString)
                             End If
@@ -693,7 +692,7 @@ Module Module1
                             Dim elem As Integer = Integer.Parse(vals(1), cult)
 
                             ' Find elem
-                            Dim num As Integer = shellTrusses.FindIndex(Function(elemNumb) elemNumb = elem) + 1
+                            Dim num As Integer = shellNumbers.FindIndex(Function(elemNumb) elemNumb = elem) + 1
 
                             ' Store lin
                             Dim lin As String = "    " + vals(0) + "    " + num.ToString
