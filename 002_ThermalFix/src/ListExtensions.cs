@@ -1,11 +1,8 @@
-using Microsoft.VisualBasic.CompilerServices;
 using System.Collections.Generic;
-using System.Runtime.CompilerServices;
 
 namespace ThermalFix
 {
-    [StandardModule]
-    public sealed class ListExtensions
+    public static class ListExtensions
     {
         /// <summary>
         /// Returns the first frontier in list order that touches nodeNumber, or null when none
@@ -14,20 +11,17 @@ namespace ThermalFix
         /// </summary>
         public static VoidFrontier LookForNextFaceWithNodeNumber(List<VoidFrontier> theList, int nodeNumber, ref bool firstOtherThanSecondNode)
         {
-            foreach (VoidFrontier let in theList)
+            foreach (VoidFrontier frontier in theList)
             {
-                VoidFrontier localLet = let;
-                bool flag2 = nodeNumber == localLet.GetSecondNodeOfFrontier();
-                if (flag2)
+                if (nodeNumber == frontier.GetSecondNodeOfFrontier())
                 {
                     firstOtherThanSecondNode = false;
-                    return localLet;
+                    return frontier;
                 }
-                bool flag3 = nodeNumber == localLet.GetFirstNodeOfFrontier();
-                if (flag3)
+                if (nodeNumber == frontier.GetFirstNodeOfFrontier())
                 {
                     firstOtherThanSecondNode = true;
-                    return localLet;
+                    return frontier;
                 }
             }
             return null;

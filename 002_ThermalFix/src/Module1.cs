@@ -2,14 +2,10 @@ using System;
 using System.IO;
 using System.Collections.Generic;
 using System.Globalization;
-using Microsoft.VisualBasic.CompilerServices;
-
-using Microsoft.VisualBasic;
 using StructuralFix;
 namespace ThermalFix
 {
-    [StandardModule]
-	sealed class Module1
+	static class Module1
 	{
 		static bool doTorsionalAnalysis = false;
 		static CultureInfo cult = CultureInfo.InvariantCulture;
@@ -25,73 +21,72 @@ namespace ThermalFix
 		}
 		static void CorrectFile(string origFile, bool checkAutotorIndication, bool isTorsionalInputFile)
 		{
-			string[] fileNames = File.ReadAllLines(origFile);
+			string[] fileLines = File.ReadAllLines(origFile);
 			List<string> allLines = new List<string>();
-			int numberOfMaterials = 0, thermalVoids = 0, FRTIERVOID = 0, numberOfNodes = 0;
+			int numberOfMaterials = 0, numberOfDimensions = 0, FRTIERVOID = 0, numberOfNodes = 0;
 			List<Entity3D> allNodes = new List<Entity3D>();
 			int numberOfSolidElements = 0;
 			List<SolidElement> allSolidElemsTemp = new List<SolidElement>();
 			if (checkAutotorIndication)
-				if (fileNames[0].ToLower().Contains("autotor"))
+				if (fileLines[0].ToLower().Contains("autotor"))
 					doTorsionalAnalysis = true;
 				else
 					doTorsionalAnalysis = false;
 			// A first line holding "autotor" or "reduction_coeff" is skipped as a header; any
 			// other first line is parsed like the rest.
-			int i = (fileNames[0].ToLower().Contains("autotor") | fileNames[0].ToLower().Contains("reduction_coeff")) ? 1 : 0;
-			for (; i <= (fileNames.Length - 1); i++)
+			int i = (fileLines[0].ToLower().Contains("autotor") | fileLines[0].ToLower().Contains("reduction_coeff")) ? 1 : 0;
+			for (; i <= (fileLines.Length - 1); i++)
 			{
-				var caseTrue = true;
                 // Tests run in this order, so a line holding both "NODOFSOLID" and "NODES" is
                 // taken as nodes. A "NNODE" or "NDIM" line is matched before the later tests.
-                if (caseTrue == fileNames[i].Contains("NNODE"))
+                if (fileLines[i].Contains("NNODE"))
 				{
-					string nodeString = Utils.SplitArg(fileNames[i])[1];
+					string nodeString = Utils.SplitArg(fileLines[i])[1];
 					numberOfNodes = int.Parse(nodeString, cult);
-					allLines.Add(fileNames[i]);
+					allLines.Add(fileLines[i]);
 				}
-                else if (caseTrue == fileNames[i].Contains("NDIM"))
+                else if (fileLines[i].Contains("NDIM"))
 				{
-					string dimensionString = Utils.SplitArg(fileNames[i])[1];
-					thermalVoids = int.Parse(dimensionString, cult);
-					allLines.Add(fileNames[i]);
+					string dimensionString = Utils.SplitArg(fileLines[i])[1];
+					numberOfDimensions = int.Parse(dimensionString, cult);
+					allLines.Add(fileLines[i]);
 				}
-                else if (caseTrue == fileNames[i].Contains("ELEMENTS"))
+                else if (fileLines[i].Contains("ELEMENTS"))
 				{
-					allLines.Add(fileNames[i]);
+					allLines.Add(fileLines[i]);
 					i++;
 					// The "SOLID" count must be parsed before NODOFSOLID, because that block reads
 					// exactly this many element lines.
-					for (; !fileNames[i].Contains("END_ELEM"); i++)
+					for (; !fileLines[i].Contains("END_ELEM"); i++)
 					{
-						if (fileNames[i].Contains("SOLID"))
+						if (fileLines[i].Contains("SOLID"))
 						{
-							string EltString = Utils.SplitArg(fileNames[i])[1];
+							string EltString = Utils.SplitArg(fileLines[i])[1];
 							numberOfSolidElements = int.Parse(EltString, cult);
 						}
-						allLines.Add(fileNames[i]);
+						allLines.Add(fileLines[i]);
 					}
-					allLines.Add(fileNames[i]);
+					allLines.Add(fileLines[i]);
 				}
-                else if (caseTrue == fileNames[i].Contains("NMAT"))
+                else if (fileLines[i].Contains("NMAT"))
 				{
-					string numOfMatString = Utils.SplitArg(fileNames[i])[1];
+					string numOfMatString = Utils.SplitArg(fileLines[i])[1];
 					numberOfMaterials = int.Parse(numOfMatString);
-					allLines.Add(fileNames[i]);
+					allLines.Add(fileLines[i]);
 				}
-                else if (caseTrue == fileNames[i].Contains("NODES"))
+                else if (fileLines[i].Contains("NODES"))
 				{
-					allLines.Add(fileNames[i]);
+					allLines.Add(fileLines[i]);
 					// This reads NNODE lines straight after the header, so NNODE must come before
 					// NODES in the file. A count of zero reads nothing.
-					for (int j = 0, loopTo1 = numberOfNodes - 1; j <= loopTo1; j++)
+					for (int j = 0; j < numberOfNodes; j++)
 					{
 						i++;
-						string[] nodeDefs = Utils.SplitArg(fileNames[i]);
+						string[] nodeDefs = Utils.SplitArg(fileLines[i]);
 						Entity3D nodeTemp;
 						// An NDIM of 2 gives z = 0. Otherwise a fourth coordinate column must
 						// exist.
-						if (thermalVoids == 2)
+						if (numberOfDimensions == 2)
 						{
 							nodeTemp = new Entity3D(double.Parse(nodeDefs[2], cult), double.Parse(nodeDefs[3], cult), 0d);
 						}
@@ -100,16 +95,16 @@ namespace ThermalFix
 							nodeTemp = new Entity3D(double.Parse(nodeDefs[2], cult), double.Parse(nodeDefs[3], cult), double.Parse(nodeDefs[4], cult));
 						}
 						allNodes.Add(nodeTemp);
-						allLines.Add(fileNames[i]);
+						allLines.Add(fileLines[i]);
 					}
 				}
-                else if (caseTrue == fileNames[i].Contains("NODOFSOLID"))
+                else if (fileLines[i].Contains("NODOFSOLID"))
 				{
-					allLines.Add(fileNames[i]);
-					for (int j = 0, loopTo2 = numberOfSolidElements - 1; j <= loopTo2; j++)
+					allLines.Add(fileLines[i]);
+					for (int j = 0; j < numberOfSolidElements; j++)
 					{
 						i++;
-						string[] solidDefs = Utils.SplitArg(fileNames[i]);
+						string[] solidDefs = Utils.SplitArg(fileLines[i]);
 						SolidElement elem = new SolidElement();
 						elem.elemNumber = int.Parse(solidDefs[1], cult);
 						elem.node1 = int.Parse(solidDefs[2], cult);
@@ -123,19 +118,19 @@ namespace ThermalFix
 						elem.mat = int.Parse(solidDefs[6], cult);
 						elem.epsrsolid = double.Parse(solidDefs[7], cult);
 						allSolidElemsTemp.Add(elem);
-						allLines.Add(fileNames[i]);
+						allLines.Add(fileLines[i]);
 					}
 				}
-                else if (caseTrue == fileNames[i].Contains("VOID"))
+                else if (fileLines[i].Contains("VOID"))
 				{
-					allLines.Add(fileNames[i]);
+					allLines.Add(fileLines[i]);
 					i++;
 					List<VoidFrontier> theListOfVoids = new List<VoidFrontier>();
 					int numOfVoids = 0;
-					for (; !fileNames[i].Contains("END_VOID"); i++)
+					for (; !fileLines[i].Contains("END_VOID"); i++)
 					{
 						numOfVoids++;
-						string[] voidDefs = Utils.SplitArg(fileNames[i]);
+						string[] voidDefs = Utils.SplitArg(fileLines[i]);
 						VoidFrontier vf = new VoidFrontier();
 						int SolidElemNum = int.Parse(voidDefs[1], cult);
 						// Element numbers are 1-based positions in the order read. Element 5 is
@@ -144,7 +139,7 @@ namespace ThermalFix
 						vf.frontier = int.Parse(voidDefs[2], cult);
 						theListOfVoids.Add(vf);
 					}
-					int numberToPlay = theListOfVoids.Count;
+					int numberOfFrontiers = theListOfVoids.Count;
 					// An empty VOID block throws here, because the chain needs a starting
 					// frontier.
 					VoidFrontier anyVoid = theListOfVoids[0];
@@ -156,7 +151,7 @@ namespace ThermalFix
 					// Each pass links the frontier sharing the current end node. The new end is
 					// the far node of that frontier. For example, edge 3-7 after node 3 moves the
 					// walk to node 7. A frontier that cannot be reached gives null and throws.
-					for (int j = 2, loopTo5 = numberToPlay; j <= loopTo5; j++)
+					for (int j = 2; j <= numberOfFrontiers; j++)
 					{
 						bool currentIndicatesFirstNode = false;
 						anyVoid = ListExtensions.LookForNextFaceWithNodeNumber(theListOfVoids, nextNode, ref currentIndicatesFirstNode);
@@ -173,26 +168,26 @@ namespace ThermalFix
 						string altPath = Path.ChangeExtension(origFile, null) + "temp.txt";
 						File.WriteAllLines(altPath, altLines);
 					}
-					allLines.Add(fileNames[i]);
+					allLines.Add(fileLines[i]);
 					// Keeps the largest VOID block count so far. It is raised to 100 later if
 					// smaller.
 					if (numOfVoids > FRTIERVOID)
 						FRTIERVOID = numOfVoids;
 				}
-                else if (caseTrue == fileNames[i].Contains("MATERIALS"))
+                else if (fileLines[i].Contains("MATERIALS"))
 				{
-					allLines.Add(fileNames[i]);
-					for (int j = 0, loopTo6 = numberOfMaterials - 1; j <= loopTo6; j++)
+					allLines.Add(fileLines[i]);
+					for (int j = 0; j < numberOfMaterials; j++)
 					{
 						i++;
-						string[] matDefs = Utils.SplitArg(fileNames[i]);
+						string[] matDefs = Utils.SplitArg(fileLines[i]);
 						// A USER1 material is replaced by the non-blank lines of its file, each
 						// prefixed with two tabs, plus a count header. For torsional input, or when
 						// no User_Mat_File follows, the two lines are copied unchanged.
 						if (matDefs[0].Contains("USER1") & !isTorsionalInputFile)
 						{
 							i++;
-							string[] matString = Utils.SplitArg(fileNames[i]);
+							string[] matString = Utils.SplitArg(fileLines[i]);
 							if (matString[0].Contains("User_Mat_File"))
 							{
 								string matFile = matString[1];
@@ -200,43 +195,41 @@ namespace ThermalFix
 								// input file.
 								string MatFilePath = Path.GetDirectoryName(origFile) + "\\" + matFile;
 								string[] onlyMatLines = File.ReadAllLines(MatFilePath);
-								var numOfLines = new List<string>();
+								var matLines = new List<string>();
 								int cnt = 0;
-								int loopTo7 = onlyMatLines.Length;
-								for (int j2 = 0, loopTo8 = loopTo7 - 1; j2 <= loopTo8; j2++)
+								for (int j2 = 0; j2 < onlyMatLines.Length; j2++)
 								{
 									if (!string.IsNullOrWhiteSpace(onlyMatLines[j2]))
 									{
 										cnt++;
-										numOfLines.Add("\t\t" + onlyMatLines[j2]);
+										matLines.Add("\t\t" + onlyMatLines[j2]);
 									}
 								}
 								allLines.Add("USER1  " + cnt);
-								foreach (string oml in numOfLines)
+								foreach (string oml in matLines)
 									allLines.Add(oml);
 							}
 							else
 							{
-								allLines.Add(fileNames[i - 1]);
-								allLines.Add(fileNames[i]);
+								allLines.Add(fileLines[i - 1]);
+								allLines.Add(fileLines[i]);
 							}
 						}
 						else
 						{
-							allLines.Add(fileNames[i]);
+							allLines.Add(fileLines[i]);
 							i++;
-							allLines.Add(fileNames[i]);
+							allLines.Add(fileLines[i]);
 						}
 					}
 				}
 				else
-					allLines.Add(fileNames[i]);
+					allLines.Add(fileLines[i]);
 			}
 			List<string> finalLines = new List<string>();
-			for (int i2 = 0, loopTo10 = allLines.Count - 1; i2 <= loopTo10; i2++)
+			for (int i2 = 0; i2 < allLines.Count; i2++)
 			{
-				bool caseTrue2 = true;
-                if (caseTrue2 == allLines[i2].Contains("FRTIERVOID"))
+                if (allLines[i2].Contains("FRTIERVOID"))
 				{
 					// The written frontier size is never below 100. For example, 12 voids give 100
 					// and 150 give 150.

@@ -148,9 +148,9 @@ namespace ThermalFix
             SolidElement castExisting = obj as SolidElement;
             if (castExisting == null)
                 return false;
-            // Non-short-circuit late-bound AND over every field. An unset numberOfNodes compares
-            // as Nothing.
-            if (Conversions.ToBoolean(Operators.AndObject(Operators.AndObject(Operators.AndObject(Operators.AndObject(Operators.AndObject(Operators.AndObject(Operators.AndObject(Operators.CompareObjectEqual(castExisting.numberOfNodes, numberOfNodes, false), castExisting.elemNumber == elemNumber), castExisting.node1 == node1), castExisting.node2 == node2), castExisting.node3 == node3), castExisting.node4 == node4), castExisting.mat == mat), castExisting.epsrsolid == epsrsolid)))
+            // Non-short-circuit AND over every field. numberOfNodes is compared late-bound, and an
+            // unset numberOfNodes compares as Nothing.
+            if (Operators.ConditionalCompareObjectEqual(castExisting.numberOfNodes, numberOfNodes, false) & castExisting.elemNumber == elemNumber & castExisting.node1 == node1 & castExisting.node2 == node2 & castExisting.node3 == node3 & castExisting.node4 == node4 & castExisting.mat == mat & castExisting.epsrsolid == epsrsolid)
                 return true;
             return false;
         }

@@ -1,12 +1,10 @@
 using System;
 
 using Microsoft.VisualBasic;
-using Microsoft.VisualBasic.CompilerServices;
 
 namespace ThermalFix
 {
-    [StandardModule]
-    sealed class Utils
+    static class Utils
     {
         /// <summary>
         /// Splits on spaces after turning tabs and newlines into spaces, dropping empty tokens. A
@@ -20,21 +18,19 @@ namespace ThermalFix
             txt = Strings.RTrim(txt);
             var arr = new string[1];
             int num = 0;
-            string[] txtArr = txt.Split(' ');
-            for (int i = 0; i < txtArr.Length; i++)
+            foreach (string token in txt.Split(' '))
             {
-                string no = txtArr[i];
                 // Because splitting happens only on spaces, any remaining token other than "" has
                 // no surrounding whitespace to trim.
-                if (Operators.CompareString(Strings.Trim(no), no, false) == 0 & Operators.CompareString(no, "", false) != 0)
+                if (Strings.Trim(token) == token & token != "")
                 {
                     if (num > 0)
                     {
                         // Grows the array one slot per token and keeps earlier entries.
-                        arr = (string[])Microsoft.VisualBasic.CompilerServices.Utils.CopyArray(arr, new string[num + 1]);
+                        Array.Resize(ref arr, num + 1);
                     }
-                    arr[num] = no;
-                    num = checked(num + 1);
+                    arr[num] = token;
+                    num++;
                 }
             }
             return arr;
