@@ -116,7 +116,6 @@ namespace TorToTemFix
         {
             int bElemNumber = 0;
             string origSAPFile = torFile.ToLower().Replace("-1.t0r", ".in");
-            string nameOfProject = Path.GetFileNameWithoutExtension(torFile);
             string temFile = "";
 
             string titleLine = "";
@@ -203,12 +202,12 @@ namespace TorToTemFix
                                 l = l + 1; // END_TRANS atlanir
                             }
 
-                            // her çubuðun belge numaralarýna göre beam_type ý
-                            // bulduktan sonra u çubuðun file numarasýný bulacaðýz
+                            // her çubuğun belge numaralarına göre beam_type ı
+                            // bulduktan sonra şu çubuğun file numarasını bulacağız
                             for (int i = 0; i <= beamCount - 1; i++)
                             {
                                 string[] arr = Utils.SplitArgs(temTitleLines[l]);
-                                string whichBEAM = arr[1]; //SAP2000 element belge numarasý
+                                string whichBEAM = arr[1]; //SAP2000 element belge numarası
                                 string whichBeamType = arr[6];
 
                                 if (beamType == Conversions.ToDouble(whichBeamType))
