@@ -765,7 +765,7 @@ Module Module1
     ''' </summary>
     Public Function SplitArg(ByVal txt As String) As String()
         ' Replace tabs and line feeds with spaces
-        txt = Replace(txt, Chr(9), " ")
+        txt = Replace(txt, vbTab, " ")
         txt = Replace(txt, vbLf, " ")
         ' Trim leading and trailing spaces
         txt = LTrim(txt)
