@@ -1,7 +1,4 @@
-using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
-using System.Diagnostics;
-using System.Runtime.CompilerServices;
 namespace ThermalFix
 {
     /// <summary>
@@ -11,21 +8,13 @@ namespace ThermalFix
     public class SolidElement
     {
         
-        [DebuggerBrowsable(DebuggerBrowsableState.Never)]
         private object _numberOfNodes;
-        [DebuggerBrowsable(DebuggerBrowsableState.Never)]
         private int _elemNumber;
-        [DebuggerBrowsable(DebuggerBrowsableState.Never)]
         private int _node1;
-        [DebuggerBrowsable(DebuggerBrowsableState.Never)]
         private int _node2;
-        [DebuggerBrowsable(DebuggerBrowsableState.Never)]
         private int _node3;
-        [DebuggerBrowsable(DebuggerBrowsableState.Never)]
         private int _node4;
-        [DebuggerBrowsable(DebuggerBrowsableState.Never)]
         private int _mat;
-        [DebuggerBrowsable(DebuggerBrowsableState.Never)]
         private double _epsrsolid;
         public SolidElement()
         {
@@ -44,7 +33,7 @@ namespace ThermalFix
 
             set
             {
-                _numberOfNodes = RuntimeHelpers.GetObjectValue(value);
+                _numberOfNodes = value;
             }
         }
 

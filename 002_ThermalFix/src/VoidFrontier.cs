@@ -1,7 +1,4 @@
 using Microsoft.VisualBasic.CompilerServices;
-using System;
-using System.Diagnostics;
-using System.Runtime.CompilerServices;
 
 namespace ThermalFix
 {
@@ -12,9 +9,7 @@ namespace ThermalFix
     public class VoidFrontier
     {
         
-        [DebuggerBrowsable(DebuggerBrowsableState.Never)]
         private int _frontier;
-        [DebuggerBrowsable(DebuggerBrowsableState.Never)]
         private SolidElement _solidElement;
         public VoidFrontier()
         {
